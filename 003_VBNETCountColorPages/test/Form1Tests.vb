@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports Xunit
-
 Public Class Form1Tests
     Private Declare Sub StandInSetRegistered Lib "ReadInfo.dll" (ByVal registered As Integer)
 
