@@ -10,6 +10,10 @@ namespace ParsingTest
     [DllImport("ReadInfo.dll", EntryPoint = "ReadInfoFromPCLFile")]
     public static extern int ReadInfoFromPCLFile(string fileName, int bIsRenderToPDF,  ref uint bwPageCount, ref uint colorPageCount, ref uint copyCount, ref double pagewidth, ref double pageheight, StringBuilder paperSizeName);
 
+    // Reads page information from a PostScript file
+    [DllImport("ReadInfo.dll", EntryPoint = "ReadInfoFromPSFile")]
+    public static extern int ReadInfoFromPSFile(string fileName, int bIsRenderToPDF,  ref uint bwPageCount, ref uint colorPageCount, ref uint copyCount, ref double pagewidth, ref double pageheight, StringBuilder paperSizeName);
+
     // 只需要在读取PCL之前调用一次
     [DllImport("ReadInfo.dll", EntryPoint = "ReadInfoSetCode")]
     public static extern void ReadInfoSetCode(string strCode);
@@ -57,8 +61,11 @@ namespace ParsingTest
       // 设置注册码，解锁
       ReadInfoSetCode("XXXXXXXXXXXXXXXXXX");
 
-      // 读取文件信息
-      ReadInfoFromPCLFile(filePath, bRender, ref bwPagesCount, ref colorPagesCount, ref copyCount, ref width, ref height, paperName);
+      // 读取文件信息: PostScript and EPS files go to the PostScript reader, all others to the PCL reader.
+      if ( filePath.EndsWith(".ps", StringComparison.OrdinalIgnoreCase) || filePath.EndsWith(".eps", StringComparison.OrdinalIgnoreCase) )
+        ReadInfoFromPSFile(filePath, bRender, ref bwPagesCount, ref colorPagesCount, ref copyCount, ref width, ref height, paperName);
+      else
+        ReadInfoFromPCLFile(filePath, bRender, ref bwPagesCount, ref colorPagesCount, ref copyCount, ref width, ref height, paperName);
     
       Console.WriteLine ( string.Format("File: {0}", filePath) );
       Console.WriteLine ( string.Format("Render To PDF: {0}", bRender) );

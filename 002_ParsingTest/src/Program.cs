@@ -52,9 +52,12 @@ namespace ParsingTest
             FileInfoCOM.FileInfoClass objFileInfo = new FileInfoClassClass();
 
             objFileInfo.com_ReadInfoSetCode("XXXXXXXXXXXXXXXXXX");
-            // The same call handles both PCL and PostScript files. The page counts, paper size,
-            // dimensions and name come back through the ref arguments.
-            objFileInfo.com_ReadInfoFromPCLFile(inputFile, renderBool, ref bw_pages, ref cl_pages,  ref iPaperSize, ref width, ref height, ref paper);
+            // PostScript and EPS files go to the PostScript reader, all others to the PCL reader. The
+            // page counts, paper size, dimensions and name come back through the ref arguments.
+            if (inputFile.EndsWith(".ps", StringComparison.OrdinalIgnoreCase) || inputFile.EndsWith(".eps", StringComparison.OrdinalIgnoreCase))
+                objFileInfo.com_ReadInfoFromPSFile(inputFile, renderBool, ref bw_pages, ref cl_pages,  ref iPaperSize, ref width, ref height, ref paper);
+            else
+                objFileInfo.com_ReadInfoFromPCLFile(inputFile, renderBool, ref bw_pages, ref cl_pages,  ref iPaperSize, ref width, ref height, ref paper);
 
             Console.WriteLine(String.Format("File: {0}", inputFile));
             Console.WriteLine(String.Format("Render To PDF: {0}", renderBool));

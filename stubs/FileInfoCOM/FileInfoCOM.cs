@@ -1,5 +1,5 @@
 // Stand-in for the FileInfoCOM interop assembly and its COM server, which can't be had here (there is
-// no COM). It holds the two members that 002_ParsingTest calls and hands them on to ReadInfo.dll.
+// no COM). It holds the three members that 002_ParsingTest calls and hands them on to ReadInfo.dll.
 using System.Runtime.InteropServices;
 using System.Text;
 
@@ -9,6 +9,7 @@ namespace FileInfoCOM
     {
         void com_ReadInfoSetCode(string code);
         int com_ReadInfoFromPCLFile(string fileName, int bIsRenderToPDF, ref int bwPageCount, ref int colorPageCount, ref int copyCount, ref double pagewidth, ref double pageheight, ref string paperSizeName);
+        int com_ReadInfoFromPSFile(string fileName, int bIsRenderToPDF, ref int bwPageCount, ref int colorPageCount, ref int copyCount, ref double pagewidth, ref double pageheight, ref string paperSizeName);
     }
 
     public class FileInfoClassClass : FileInfoClass
@@ -18,6 +19,9 @@ namespace FileInfoCOM
 
         [DllImport("ReadInfo.dll")]
         static extern int ReadInfoFromPCLFile(string fileName, int bIsRenderToPDF, ref int bwPageCount, ref int colorPageCount, ref int copyCount, ref double pagewidth, ref double pageheight, StringBuilder paperSizeName);
+
+        [DllImport("ReadInfo.dll")]
+        static extern int ReadInfoFromPSFile(string fileName, int bIsRenderToPDF, ref int bwPageCount, ref int colorPageCount, ref int copyCount, ref double pagewidth, ref double pageheight, StringBuilder paperSizeName);
 
         public void com_ReadInfoSetCode(string code)
         {
@@ -29,6 +33,15 @@ namespace FileInfoCOM
             var name = new StringBuilder(300);
             int result = ReadInfoFromPCLFile(fileName, bIsRenderToPDF, ref bwPageCount, ref colorPageCount, ref copyCount, ref pagewidth, ref pageheight, name);
             // Where the read writes no name, the caller's string is left as it was.
+            if (name.Length > 0)
+                paperSizeName = name.ToString();
+            return result;
+        }
+
+        public int com_ReadInfoFromPSFile(string fileName, int bIsRenderToPDF, ref int bwPageCount, ref int colorPageCount, ref int copyCount, ref double pagewidth, ref double pageheight, ref string paperSizeName)
+        {
+            var name = new StringBuilder(300);
+            int result = ReadInfoFromPSFile(fileName, bIsRenderToPDF, ref bwPageCount, ref colorPageCount, ref copyCount, ref pagewidth, ref pageheight, name);
             if (name.Length > 0)
                 paperSizeName = name.ToString();
             return result;

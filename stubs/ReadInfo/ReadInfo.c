@@ -1,6 +1,6 @@
 /* Stand-in for ReadInfo.dll, the native print-file reading library that the sample programs call.
-   The library itself can't be had here, so this one does its work: it tells PCL from PostScript by
-   content, sorts the pages into BW, grey and colour, and reports copies, page size and paper name.
+   The library itself can't be had here, so this one does its work: each reader reads only its own
+   language, told by content, sorts the pages into BW, grey and colour, and reports copies, page size and paper name.
    PostScript and EPS are rendered by Ghostscript (gs on PATH); PCL 5 is scanned here. It holds no
    valid registration code: no code unlocks it, only a test's own call to StandInSetRegistered. */
 #define _GNU_SOURCE
@@ -133,7 +133,7 @@ static void readPCL(const unsigned char *data, long size)
   if (marks) addPage(pageClass, papers[paper].width, papers[paper].height);
 }
 
-static int readFile(const char *name, int renderToPDF, unsigned *bwPageCount, unsigned *colorPageCount,
+static int readFile(const char *name, int postScript, int renderToPDF, unsigned *bwPageCount, unsigned *colorPageCount,
                     unsigned *copyCount, double *pagewidth, double *pageheight, char *paperSizeName)
 {
   lastReadOk = pageCount = 0;
@@ -153,7 +153,11 @@ static int readFile(const char *name, int renderToPDF, unsigned *bwPageCount, un
   failure = "the file is missing or unreadable";
   if (ok) {
     long start = skipPJL(data, size);
-    if (!memcmp(data + start, "%!", 2) || !memcmp(data + start, "\xC5\xD0\xD3\xC6", 4)) {
+    int isPostScript = !memcmp(data + start, "%!", 2) || !memcmp(data + start, "\xC5\xD0\xD3\xC6", 4);
+    if (isPostScript != postScript) {
+      failure = postScript ? "not a PostScript file" : "not a PCL file";
+      ok = 0;
+    } else if (isPostScript) {
       language = "PostScript";
       failure = "Ghostscript could not render the file";
       ok = readPostScript(data, size, renderToPDF);
@@ -183,13 +187,13 @@ static int readFile(const char *name, int renderToPDF, unsigned *bwPageCount, un
 int ReadInfoFromPCLFile(const char *fileName, int bIsRenderToPDF, unsigned *bwPageCount, unsigned *colorPageCount,
                         unsigned *copyCount, double *pagewidth, double *pageheight, char *paperSizeName)
 {
-  return readFile(fileName, bIsRenderToPDF, bwPageCount, colorPageCount, copyCount, pagewidth, pageheight, paperSizeName);
+  return readFile(fileName, 0, bIsRenderToPDF, bwPageCount, colorPageCount, copyCount, pagewidth, pageheight, paperSizeName);
 }
 
 int ReadInfoFromPSFile(const char *fileName, int bIsRenderToPDF, unsigned *bwPageCount, unsigned *colorPageCount,
                        unsigned *copyCount, double *pagewidth, double *pageheight, char *paperSizeName)
 {
-  return readFile(fileName, bIsRenderToPDF, bwPageCount, colorPageCount, copyCount, pagewidth, pageheight, paperSizeName);
+  return readFile(fileName, 1, bIsRenderToPDF, bwPageCount, colorPageCount, copyCount, pagewidth, pageheight, paperSizeName);
 }
 
 /* No code is valid for the stand-in, so the check stays in force. */
