@@ -23,6 +23,14 @@ namespace FileInfoCOM
         [DllImport("ReadInfo.dll")]
         static extern int ReadInfoFromPSFile(string fileName, int bIsRenderToPDF, ref int bwPageCount, ref int colorPageCount, ref int copyCount, ref double pagewidth, ref double pageheight, StringBuilder paperSizeName);
 
+        // Where the read writes no name, the caller's string is left as it was.
+        static int TakeName(int result, StringBuilder name, ref string paperSizeName)
+        {
+            if (name.Length > 0)
+                paperSizeName = name.ToString();
+            return result;
+        }
+
         public void com_ReadInfoSetCode(string code)
         {
             ReadInfoSetCode(code);
@@ -31,20 +39,13 @@ namespace FileInfoCOM
         public int com_ReadInfoFromPCLFile(string fileName, int bIsRenderToPDF, ref int bwPageCount, ref int colorPageCount, ref int copyCount, ref double pagewidth, ref double pageheight, ref string paperSizeName)
         {
             var name = new StringBuilder(300);
-            int result = ReadInfoFromPCLFile(fileName, bIsRenderToPDF, ref bwPageCount, ref colorPageCount, ref copyCount, ref pagewidth, ref pageheight, name);
-            // Where the read writes no name, the caller's string is left as it was.
-            if (name.Length > 0)
-                paperSizeName = name.ToString();
-            return result;
+            return TakeName(ReadInfoFromPCLFile(fileName, bIsRenderToPDF, ref bwPageCount, ref colorPageCount, ref copyCount, ref pagewidth, ref pageheight, name), name, ref paperSizeName);
         }
 
         public int com_ReadInfoFromPSFile(string fileName, int bIsRenderToPDF, ref int bwPageCount, ref int colorPageCount, ref int copyCount, ref double pagewidth, ref double pageheight, ref string paperSizeName)
         {
             var name = new StringBuilder(300);
-            int result = ReadInfoFromPSFile(fileName, bIsRenderToPDF, ref bwPageCount, ref colorPageCount, ref copyCount, ref pagewidth, ref pageheight, name);
-            if (name.Length > 0)
-                paperSizeName = name.ToString();
-            return result;
+            return TakeName(ReadInfoFromPSFile(fileName, bIsRenderToPDF, ref bwPageCount, ref colorPageCount, ref copyCount, ref pagewidth, ref pageheight, name), name, ref paperSizeName);
         }
     }
 }
