@@ -37,7 +37,7 @@ namespace ParsingTest
             int bw_pages = 0;
             int cl_pages = 0;
 
-            int iPaperSize = 0;
+            int copyCount = 0;
 
             Double width, height;
             width = 0.0;
@@ -53,11 +53,11 @@ namespace ParsingTest
 
             objFileInfo.com_ReadInfoSetCode("XXXXXXXXXXXXXXXXXX");
             // PostScript and EPS files go to the PostScript reader, all others to the PCL reader. The
-            // page counts, paper size, dimensions and name come back through the ref arguments.
+            // page counts, copies, dimensions and paper name come back through the ref arguments.
             if (inputFile.EndsWith(".ps", StringComparison.OrdinalIgnoreCase) || inputFile.EndsWith(".eps", StringComparison.OrdinalIgnoreCase))
-                objFileInfo.com_ReadInfoFromPSFile(inputFile, renderBool, ref bw_pages, ref cl_pages,  ref iPaperSize, ref width, ref height, ref paper);
+                objFileInfo.com_ReadInfoFromPSFile(inputFile, renderBool, ref bw_pages, ref cl_pages,  ref copyCount, ref width, ref height, ref paper);
             else
-                objFileInfo.com_ReadInfoFromPCLFile(inputFile, renderBool, ref bw_pages, ref cl_pages,  ref iPaperSize, ref width, ref height, ref paper);
+                objFileInfo.com_ReadInfoFromPCLFile(inputFile, renderBool, ref bw_pages, ref cl_pages,  ref copyCount, ref width, ref height, ref paper);
 
             Console.WriteLine(String.Format("File: {0}", inputFile));
             Console.WriteLine(String.Format("Render To PDF: {0}", renderBool));
